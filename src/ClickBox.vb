@@ -1,3 +1,4 @@
+Namespace KR
 ''' <summary>
 ''' Tappable two-state box. Each tap advances Value, raises ValueChange and redraws. Drawing goes to
 ''' an off-screen bitmap first, which is then copied to the screen in one step.
@@ -111,7 +112,7 @@ Public Class ClickBox
             updatedata()
         End Set
     End Property
-    Dim mText As String
+    Dim mText As String = ""
     Public Overrides Property Text() As String
         Get
 
@@ -152,3 +153,4 @@ Public Class ClickBox
         updatedata()
     End Sub
 End Class
+End Namespace

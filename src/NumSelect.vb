@@ -1,3 +1,4 @@
+Namespace KR
 Public Class NumSelect
     Inherits System.Windows.Forms.Control
 
@@ -346,3 +347,4 @@ Public Class NumSelect
 
 
 End Class
+End Namespace

@@ -215,6 +215,7 @@ Sub New()
     End Sub
 
     Private Sub RecordScroll_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles RecordScroll.ValueChanged
+        If loading = 1 Then Exit Sub
         drawUSDA(RecordScroll.Value)
     End Sub
     Private Sub lookupcheck(ByVal tx As String)
@@ -233,7 +234,7 @@ Sub New()
         ' goes to 919 and row 3 is selected.
         If lout > maxi Then
             RecordScroll.Value = maxi
-            USDARecords.Items(lout - maxi).Selected = True
+            USDARecords.Items(CInt(lout - maxi)).Selected = True
         Else
             ' Setting the scroll value raises ValueChanged, which redraws the view so the match is
             ' in row 0.
