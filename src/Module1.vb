@@ -123,7 +123,7 @@ Module Module1
            System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase
 
         ' Return the directory name from the path  
-        tapppath = System.IO.Path.GetDirectoryName(thisPath)
+        tapppath = System.IO.Path.GetDirectoryName(New Uri(thisPath).LocalPath)
         Return tapppath
 
 

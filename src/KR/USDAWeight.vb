@@ -154,6 +154,7 @@ Sub New()
         USDARecords.View = View.Details
         USDARecords.HeaderStyle = ColumnHeaderStyle.None
         USDARecords.FullRowSelect = True
+        USDARecords.MultiSelect = False
         Dim idx As Integer
         Dim i2 As System.Windows.Forms.ListViewItem
         ' Creates the nine visible rows that drawUSDA fills, starting at the scroll value.
@@ -421,7 +422,7 @@ gifs:
     Private Function getmypath() As String
 
         Dim codeBase As String = System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase
-        Dim text2 As String = System.IO.Path.GetDirectoryName(codeBase)
+        Dim text2 As String = System.IO.Path.GetDirectoryName(New Uri(codeBase).LocalPath)
         Dim tmp As String = text2
         Return tmp
     End Function
