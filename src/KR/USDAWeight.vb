@@ -29,7 +29,8 @@ Partial Public Class USDAWeight
 Sub New()
 
 
-        ' Stays 1 until every control exists, which blocks USDAupdate and UpdateIndicator.
+        ' Stays 1 until every control exists, which blocks USDAupdate, UpdateIndicator and the scroll
+        ' bar's redraw.
         loading = 1
 
         Me.Location = New Point(0, 0)
