@@ -143,14 +143,23 @@ Public Class ClickBox
     End Property
     Public Sub SetSize(ByVal tsize As System.Drawing.Size)
         ' Width and Height are set before the new bitmap is made so the buffer matches the new
-        ' size. tg is rebuilt because it still draws into the old bitmap.
-        bm.Dispose()
+        ' size. tg is rebuilt because it still draws into the old bitmap, and tgscreen because
+        ' Mono clips it to the size it was made at.
         Width = tsize.Width
         Height = tsize.Height
+        bm.Dispose()
         bm = New Bitmap(Width, Height)
         tg.Dispose()
         tg = Graphics.FromImage(bm)
+        tgscreen.Dispose()
+        tgscreen = CreateGraphics()
         updatedata()
+    End Sub
+    ' A size set through Size or Width, as the designer, docking and anchoring do, rebuilds the same
+    ' way.
+    Protected Overrides Sub OnResize(ByVal e As EventArgs)
+        MyBase.OnResize(e)
+        If Not tg Is Nothing Then SetSize(Size)
     End Sub
 End Class
 End Namespace

@@ -319,16 +319,18 @@ Public Class NumSelect
         End Set
     End Property
     ''' <summary>
-    ''' Rebuilds everything that depends on the size: the bitmap, its Graphics, the arrow positions
-    ''' and the drag range.
+    ''' Rebuilds everything that depends on the size: the bitmap, its Graphics, the screen Graphics,
+    ''' the arrow positions and the drag range.
     ''' </summary>
     Public Sub SetSize(ByVal tsize As Size)
-        bm.Dispose()
         Me.Width = tsize.Width
         Me.Height = tsize.Height
+        bm.Dispose()
         bm = New Bitmap(Me.Width, Me.Height)
         tg.Dispose()
         tg = Graphics.FromImage(bm)
+        tgscreen.Dispose()
+        tgscreen = Me.CreateGraphics
         RightArrow(0).X = 9 + Me.Width - 24
         RightArrow(1).X = 4 + Me.Width - 24
         RightArrow(2).X = 4 + Me.Width - 24
@@ -343,6 +345,14 @@ Public Class NumSelect
         DownArrow(3).X = 2 + Me.Width - 12
         maxdrag = Me.Width - 48
         updatedata()
+    End Sub
+    ''' <summary>
+    ''' A size set through Size or Width, as the designer, docking and anchoring do, rebuilds the
+    ''' same way.
+    ''' </summary>
+    Protected Overrides Sub OnResize(ByVal e As EventArgs)
+        MyBase.OnResize(e)
+        If Not tg Is Nothing Then SetSize(Me.Size)
     End Sub
 
 

@@ -77,6 +77,12 @@ Public Class PanelTests
         Raise(Panel.NumSelector, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, 56, 3, 0))
         Raise(Panel.NumSelector, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 56, 3, 0))
         Assert.Equal(51.0F, Panel.NumSelector.Value)
+        ' Sized through Width, as a designer or docking does, it takes the same 82 px of travel.
+        Using sized As New NumSelect With {.Width = 130}
+            Raise(sized, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 15, 3, 0))
+            Raise(sized, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, 56, 3, 0))
+            Assert.Equal(51.0F, sized.Value)
+        End Using
     End Sub
 
     <Fact>
