@@ -161,5 +161,13 @@ Public Class ClickBox
         MyBase.OnResize(e)
         If Not tg Is Nothing Then SetSize(Size)
     End Sub
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        MyBase.Dispose(disposing)
+        If disposing Then
+            For Each d As IDisposable In New IDisposable() {tg, tgscreen, bm, fnt, fntb, SliderBrush, SliderPen, WhiteBrush, BlackBrush, BlackPen, DarkPen}
+                d.Dispose()
+            Next
+        End If
+    End Sub
 End Class
 End Namespace

@@ -354,6 +354,14 @@ Public Class NumSelect
         MyBase.OnResize(e)
         If Not tg Is Nothing Then SetSize(Me.Size)
     End Sub
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        MyBase.Dispose(disposing)
+        If disposing Then
+            For Each d As IDisposable In New IDisposable() {tg, tgscreen, bm, fnt, fntb, BlackPen, DarkPen, WhiteBrush, SliderBrush, SliderPen, BlackBrush, GreyBrush}
+                d.Dispose()
+            Next
+        End If
+    End Sub
 
 
 End Class

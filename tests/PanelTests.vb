@@ -3,20 +3,21 @@ Imports NutriScaleAtHand.KR
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' The food table panel as the start builds it, over the shipped nmsup2.dll. The panel keeps the
-''' file open, so the whole class shares one window.
+''' The food table panel as the start builds it, over the shipped nmsup2.dll, in a new window for
+''' each test. Each window is closed after its test, and the next one opens the table again.
 ''' </summary>
 Public Class PanelTests
-    Private Shared ReadOnly Window As Form = MainForm()
+    Implements IDisposable
+
+    Private ReadOnly Window As Form = MainForm()
     Private ReadOnly Panel As USDAWeight = CType(Window.Controls(0), USDAWeight)
 
     Public Sub New()
         Window.Show()
-        Panel.LookUp.Text = ""
-        Panel.USDARecords.SelectedIndices.Clear()
-        Panel.RecordScroll.Value = 1
-        Panel.ClickerBox.Value = 1
-        Panel.NumSelector.Value = 1
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Window.Dispose()
     End Sub
 
     Private Shared Sub Raise(ByVal target As Control, ByVal name As String, ByVal e As MouseEventArgs)

@@ -197,6 +197,11 @@ Sub New()
         Pen.Dispose()
 
     End Sub
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        MyBase.Dispose(disposing)
+        ' The food table is closed with the panel, so the next panel can open it.
+        If disposing And FileOpen = 1 Then brUSDA.Close()
+    End Sub
     Private Sub LookUp_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles LookUp.TextChanged
         lookupcheck(LookUp.Text)
     End Sub
