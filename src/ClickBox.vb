@@ -67,7 +67,7 @@ Public Class ClickBox
             tg.DrawString(mText & " " & mText1, Font, BlackBrush, CSng(Width / 2 - tf.Width / 2), 1)
 
         Else
-            tf = tg.MeasureString(mText & " " & mText2, fntb)
+            tf = tg.MeasureString(mText & " " & mText2, Font)
             tg.DrawString(mText & " " & mText2, Font, BlackBrush, CSng(Width / 2 - tf.Width / 2), 1)
 
         End If
@@ -106,7 +106,7 @@ Public Class ClickBox
         Set(ByVal Value As Integer)
             mValue = Value
             If mValue > mMaxValue Then
-                mValue = 0
+                mValue = 1
             End If
 
             updatedata()
