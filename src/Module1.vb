@@ -103,6 +103,8 @@ Module Module1
         ' Starts the browser with tpath as its command line and does not wait. Failure is not
         ' reported.
         CreateProcess("iexplore.exe", tpath, IntPtr.Zero, IntPtr.Zero, 0, 0, IntPtr.Zero, IntPtr.Zero, New Byte(128) {}, procInfo)
+        CloseHandle(procInfo.Thread)
+        CloseHandle(procInfo.Process)
 
     End Sub
     Public Sub runprog(ByVal tfile As String, ByVal targ As String)
@@ -110,9 +112,12 @@ Module Module1
 
 
         CreateProcess(tfile, targ, IntPtr.Zero, IntPtr.Zero, 0, 0, IntPtr.Zero, IntPtr.Zero, New Byte(128) {}, procInfo)
+        CloseHandle(procInfo.Thread)
+        CloseHandle(procInfo.Process)
 
     End Sub
     Private Declare Function CreateProcess Lib "coredll.Dll" (ByVal strImageName As String, ByVal strCmdLine As String, ByVal pProcessAttributes As IntPtr, ByVal pThreadAttributes As IntPtr, ByVal bInheritsHandle As Integer, ByVal dwCreationFlags As Integer, ByVal pEnvironment As IntPtr, ByVal pCurrentDir As IntPtr, ByVal bArray() As Byte, ByVal oProc As ProcessInfo) As Integer
+    Private Declare Function CloseHandle Lib "coredll.Dll" (ByVal hObject As Integer) As Integer
 
     Public Function apppath() As String
 
