@@ -293,7 +293,7 @@ Public Class NumSelect
             ' 12, and the remainder times 10 is about 2.99999 in Single. That is rounded to 3 when
             ' it is stored in the Integer, not cut to 2.
             mHValue = Fix(Value)
-            mDValue = CSng((Value - Me.mHValue) * 10)
+            mDValue = (Value - Me.mHValue) * 10
             updatedata()
         End Set
     End Property

@@ -48,14 +48,14 @@ Sub New()
         End Try
         maxnum = countRecords()
         FoodSel = New FoodItem
-        Me.BackColor = System.Drawing.Color.FromArgb((CType(255, System.Byte)), (CType(221, System.Byte)), (CType(255, System.Byte)))
+        Me.BackColor = System.Drawing.Color.FromArgb(255, 221, 255)
 
         NumSelector = New NumSelect
         NumSelector.Location = New Point(4, 64)
         NumSelector.SetSize(New Size(Me.Width - 110, 16))
         NumSelector.Value = 1
         NumSelector.ForeColor = Color.DarkSalmon
-        NumSelector.BackColor = System.Drawing.Color.FromArgb((CType(255, System.Byte)), (CType(224, System.Byte)), (CType(192, System.Byte)))
+        NumSelector.BackColor = System.Drawing.Color.FromArgb(255, 224, 192)
         Me.Controls.Add(NumSelector)
 
         ClickerBox = New ClickBox
@@ -64,7 +64,7 @@ Sub New()
         ClickerBox.Text1 = "Oz"
         ClickerBox.Text2 = "g"
         ClickerBox.Value = 1
-        ClickerBox.BackColor = System.Drawing.Color.FromArgb((CType(255, System.Byte)), (CType(224, System.Byte)), (CType(192, System.Byte)))
+        ClickerBox.BackColor = System.Drawing.Color.FromArgb(255, 224, 192)
         ClickerBox.Font = New System.Drawing.Font(System.Drawing.FontFamily.GenericSansSerif, 8.25!, System.Drawing.FontStyle.Bold)
         Me.Controls.Add(ClickerBox)
 
@@ -85,7 +85,7 @@ Sub New()
         Desc.Locked = True
         Desc.MultiLine = True
         Desc.TextAlign = HorizontalAlignment.Center
-        Desc.BackColor = Color.FromArgb((CType(255, System.Byte)), (CType(245, System.Byte)), (CType(255, System.Byte)))
+        Desc.BackColor = Color.FromArgb(255, 245, 255)
         Desc.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold)
         Me.Controls.Add(Desc)
 
@@ -96,7 +96,7 @@ Sub New()
         LookUp.Width = 67
         LookUp.InputPanel = inpobject
         LookUp.MultiLine = False
-        LookUp.BackColor = Color.FromArgb((CType(255, System.Byte)), (CType(245, System.Byte)), (CType(255, System.Byte)))
+        LookUp.BackColor = Color.FromArgb(255, 245, 255)
         LookUp.Font = New System.Drawing.Font("Tahoma", 9, System.Drawing.FontStyle.Bold)
         LookUp.ForeColor = System.Drawing.Color.Firebrick
         Me.Controls.Add(LookUp)
@@ -282,14 +282,14 @@ gifs:
             ts = brUSDA.ReadString
             If Mid(ts, 1, Len(targstr)).ToUpper() = targstr.ToUpper() Then
                 tmp = cur
-                LookUp.ForeColor = Color.FromArgb((CType(0, System.Byte)), (CType(0, System.Byte)), (CType(0, System.Byte)))
+                LookUp.ForeColor = Color.FromArgb(0, 0, 0)
                 Exit Do
             End If
             ' If high, low and cur are unchanged over a whole pass, the search has stopped moving
             ' and ends as not found.
             If dm1 = high And dm2 = low And tmp = cur Then
                 tmp = cur
-                LookUp.ForeColor = Color.FromArgb((CType(255, System.Byte)), (CType(0, System.Byte)), (CType(0, System.Byte)))
+                LookUp.ForeColor = Color.FromArgb(255, 0, 0)
 
                 Exit Do
             End If
@@ -310,7 +310,7 @@ gifs:
             End If
             If cur > high Or cur < low Then
                 tmp = cur
-                LookUp.ForeColor = Color.FromArgb((CType(255, System.Byte)), (CType(0, System.Byte)), (CType(0, System.Byte)))
+                LookUp.ForeColor = Color.FromArgb(255, 0, 0)
                 Exit Do
             End If
 
@@ -320,7 +320,7 @@ gifs:
             If loopprot > 25 Then
                 MsgBox("Too Much")
                 tmp = cur
-                LookUp.ForeColor = Color.FromArgb((CType(255, System.Byte)), (CType(0, System.Byte)), (CType(0, System.Byte)))
+                LookUp.ForeColor = Color.FromArgb(255, 0, 0)
                 Exit Do
             End If
         Loop
@@ -428,9 +428,7 @@ gifs:
     Private Function getmypath() As String
 
         Dim codeBase As String = System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase
-        Dim text2 As String = System.IO.Path.GetDirectoryName(New Uri(codeBase).LocalPath)
-        Dim tmp As String = text2
-        Return tmp
+        Return System.IO.Path.GetDirectoryName(New Uri(codeBase).LocalPath)
     End Function
     Private Sub getUSDArecord(ByVal trec As Long)
         If trec < 1 Or FileOpen = 0 Then Exit Sub
@@ -439,13 +437,11 @@ gifs:
         brUSDA.BaseStream.Seek((89 * trec) - 89, SeekOrigin.Begin)
     End Sub
     Public Function countRecords()
-        Dim skips As Object
         ' Without a data file, 925 is used so the scroll bar still gets a range.
         If FileOpen = 0 Then Return 925
         brUSDA.BaseStream.Seek(0, SeekOrigin.End)
         ' Record count is file length over the slot size; an 82325-byte file gives 925 records.
-        skips = brUSDA.BaseStream.Position / 89
-        Return skips
+        Return brUSDA.BaseStream.Position / 89
 
 
     End Function
