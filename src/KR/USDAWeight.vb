@@ -4,7 +4,7 @@ Imports Microsoft.WindowsCE.Forms
 Namespace KR
 Partial Public Class USDAWeight
 
-    Public event doClipCopy(byval tData as string)
+    Public Event doClipCopy(ByVal tData As String)
 
 
     Dim loading As Integer = 1
@@ -78,24 +78,24 @@ Sub New()
         Me.Controls.Add(RecordScroll)
 
         Desc = New TextBoxPlus
-        Desc.top = 33
-        Desc.left = 4
+        Desc.Top = 33
+        Desc.Left = 4
         Desc.Height = 32
         Desc.Width = Me.Width - 23
         Desc.Locked = True
-        Desc.MultiLine = True
+        Desc.Multiline = True
         Desc.TextAlign = HorizontalAlignment.Center
         Desc.BackColor = Color.FromArgb(255, 245, 255)
         Desc.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold)
         Me.Controls.Add(Desc)
 
         LookUp = New TextBoxPlus
-        LookUp.top = 4
-        LookUp.left = 4
+        LookUp.Top = 4
+        LookUp.Left = 4
         LookUp.Height = 22
         LookUp.Width = 67
         LookUp.InputPanel = inpobject
-        LookUp.MultiLine = False
+        LookUp.Multiline = False
         LookUp.BackColor = Color.FromArgb(255, 245, 255)
         LookUp.Font = New System.Drawing.Font("Tahoma", 9, System.Drawing.FontStyle.Bold)
         LookUp.ForeColor = System.Drawing.Color.Firebrick
@@ -246,7 +246,7 @@ Sub New()
             ' Setting the scroll value raises ValueChanged, which redraws the view so the match is
             ' in row 0.
             RecordScroll.Value = lout
-            USDARecords.Items(0).selected = True
+            USDARecords.Items(0).Selected = True
         End If
 
 
@@ -329,7 +329,7 @@ gifs:
         Return tmp
     End Function
 
-    Public sub USDAupdate()
+    Public Sub USDAupdate()
 
         ' Calls made while the constructor is still building controls do nothing; the last call in
         ' the constructor does the first real update.
@@ -351,7 +351,7 @@ gifs:
         If FileOpen = 1 Then
 
             getUSDArecord(usdarecordsx(USDARecords.SelectedIndices(0)))
-            Desc.Text = Replace(brUSDA.ReadString.trimend, ",", ", ")
+            Desc.Text = Replace(brUSDA.ReadString.TrimEnd, ",", ", ")
 
             FoodSel.Desc = Desc.Text
 
@@ -410,7 +410,7 @@ gifs:
                 brUSDA.BaseStream.Seek((89 * tidx) - 89, SeekOrigin.Begin)
                 Try
                     ' A failed read leaves the row with its previous text.
-                    USDARecords.Items(idx).Text = brUSDA.ReadString.trimend
+                    USDARecords.Items(idx).Text = brUSDA.ReadString.TrimEnd
                 Catch ex As Exception
                     ers = ex
                 End Try
